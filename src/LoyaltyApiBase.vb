@@ -475,10 +475,10 @@ Public MustInherit Class LoyaltyApiBase
         If fFilter.StartTimestamp > DateTime.MinValue Then
             ' The format has minute precision, so seconds are dropped. K adds the offset for
             ' Local values, Z for Utc, and nothing for Unspecified.
-            rqp.Add("start_at", fFilter.StartTimestamp.ToString("yyyy-MM-ddTHH:mmK"))
+            rqp.Add("start_at", fFilter.StartTimestamp.ToString("yyyy-MM-ddTHH:mmK", Globalization.CultureInfo.InvariantCulture))
         End If
         If fFilter.EndTimestamp < DateTime.MaxValue Then
-            rqp.Add("end_at", fFilter.EndTimestamp.ToString("yyyy-MM-ddTHH:mmK"))
+            rqp.Add("end_at", fFilter.EndTimestamp.ToString("yyyy-MM-ddTHH:mmK", Globalization.CultureInfo.InvariantCulture))
         End If
 
         ' Loop through the result pages
@@ -545,8 +545,8 @@ Public MustInherit Class LoyaltyApiBase
         End Select
         ' The search window runs from one minute before to one minute after the transaction
         ' time, at minute precision. Results are then matched by TransactionID below.
-        rqp.Add("start_at", tTransaction.TransactionTimestamp.AddMinutes(-1).ToString("yyyy-MM-ddTHH:mmK"))
-        rqp.Add("end_at", tTransaction.TransactionTimestamp.AddMinutes(1).ToString("yyyy-MM-ddTHH:mmK"))
+        rqp.Add("start_at", tTransaction.TransactionTimestamp.AddMinutes(-1).ToString("yyyy-MM-ddTHH:mmK", Globalization.CultureInfo.InvariantCulture))
+        rqp.Add("end_at", tTransaction.TransactionTimestamp.AddMinutes(1).ToString("yyyy-MM-ddTHH:mmK", Globalization.CultureInfo.InvariantCulture))
 
         ' Loop through the result pages
         Dim intCurrentPage As Integer

@@ -34,6 +34,17 @@ Public Class ServiceFixture
         End Using
     End Sub
 
+    ' Calls fCall with the current culture set to Thai, whose calendar counts years from another era.
+    Public Shared Function InThaiCulture(Of T)(ByVal fCall As Func(Of T)) As T
+        Dim ciCurrent As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("th-TH")
+        Try
+            Return fCall()
+        Finally
+            Globalization.CultureInfo.CurrentCulture = ciCurrent
+        End Try
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.SetEnvironmentVariable("LOYALTY_API_BASE_URI", Nothing)
         m_rsServer.Stop()

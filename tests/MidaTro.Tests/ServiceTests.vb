@@ -117,6 +117,7 @@ Public Class ServiceTests
         Dim lstToday As List(Of Integer) = IDs(api.GetTransactions(Filter.Today()))
         Assert.Contains(tCash.TransactionID, lstToday)
         Assert.Contains(tPoints.TransactionID, lstToday)
+        Assert.Contains(tCash.TransactionID, IDs(ServiceFixture.InThaiCulture(Function() api.GetTransactions(Filter.Today()))))
     End Sub
 
     <Fact>
@@ -126,6 +127,7 @@ Public Class ServiceTests
         Assert.Equal(TransactionStatusEnum.Pending, api.GetTransactionStaus(tPoints))
         m_sfService.Accept(tPoints)
         Assert.Equal(TransactionStatusEnum.Complete, api.GetTransactionStaus(tPoints))
+        Assert.Equal(TransactionStatusEnum.Complete, ServiceFixture.InThaiCulture(Function() api.GetTransactionStaus(tPoints)))
         Assert.Equal(TransactionStatusEnum.Pending, api.GetTransactionStaus(api.BeginRefund(-5D, tPoints.TransactionID)))
     End Sub
 
