@@ -380,7 +380,7 @@ Public MustInherit Class LoyaltyApiBase
 
     End Sub
 
-#Region "L01"
+#Region "GetTransactions"
 
     ''' <summary>
     ''' GetTransactions method. Returns a list of the latest transactions.
